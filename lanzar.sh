@@ -20,7 +20,8 @@ for producto in CONTASOL ESTIMASOL FACTUSOL GESTORSOL NOMINASOL TICTAC_FICHAJE T
 done
 
 mono stubs/ServidorDescargas/bin/Debug/net48/ServidorDescargas.exe ejecucion/servidor 8021 &
-trap 'kill $!' EXIT
+servidor=$!
+trap 'kill $servidor' EXIT
 until (exec 3<>/dev/tcp/127.0.0.1/8021) 2>/dev/null; do sleep 0.2; done
 
 cd ejecucion/lanzador
