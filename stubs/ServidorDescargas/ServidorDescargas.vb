@@ -35,7 +35,8 @@ Module ServidorDescargas
         Loop
 
         ' A proxy-form target holds the whole URL, an origin-form one only the path: both end up as the path.
-        Dim vRuta As String = New Uri(New Uri("http://downloads.example"), vPeticion.Split(" "c)(1)).AbsolutePath
+        Dim vPartes As String() = vPeticion.Split(" "c)
+        Dim vRuta As String = New Uri(New Uri("http://downloads.example"), vPartes(1)).AbsolutePath
         Dim vFichero As String = Path.Combine(vCarpeta, Path.GetFileName(vRuta))
         Dim vContenido As Byte() = New Byte() {}
         Dim vEstado As String = "404 Not Found"
@@ -44,7 +45,7 @@ Module ServidorDescargas
             vEstado = "200 OK"
         End If
 
-        Console.WriteLine(vPeticion.Split(" "c)(0) & " " & vRuta & " " & vEstado)
+        Console.WriteLine(vPartes(0) & " " & vRuta & " " & vEstado)
         Dim vCabecera As Byte() = Encoding.ASCII.GetBytes("HTTP/1.1 " & vEstado & vbCrLf & "Content-Length: " & vContenido.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
         vFlujo.Write(vCabecera, 0, vCabecera.Length)
         vFlujo.Write(vContenido, 0, vContenido.Length)
