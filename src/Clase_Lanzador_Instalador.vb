@@ -93,7 +93,7 @@ Public Class Clase_Lanzador_Instalador
                                                           prc_DescargaCompletada()
                                                       End Sub
 
-            WClient.DownloadFileAsync(New Uri("http://downloads.example/2021/Instalaciones/" & V_Aplicacion & ".exe"), V_RutaActual & V_Aplicacion & ".exe")
+            WClient.DownloadFileAsync(New Uri("https://downloads.example/2021/Instalaciones/" & V_Aplicacion & ".exe"), V_RutaActual & V_Aplicacion & ".exe")
         End If
 
 
@@ -133,7 +133,7 @@ Public Class Clase_Lanzador_Instalador
             If Me.V_Es360 = 0 Then
                 ejecutable = Process.Start(V_RutaActual & V_Aplicacion & ".exe", "/instance=default")
             Else
-                ejecutable = Process.Start(V_RutaActual & V_Aplicacion & ".exe", "/instance=1 /v""IS_360=1 MYPRODUCTNAME=\""" & V_Aplicacion & " 360\"" INSTALLDIR=\""" & V_RutaInstalacion & """")
+                ejecutable = Process.Start(V_RutaActual & V_Aplicacion & ".exe", "/instance=1 /v""IS_360=1 MYPRODUCTNAME=\""" & V_Aplicacion & " 360\"" INSTALLDIR=\""" & V_RutaInstalacion & "\""""")
             End If
 
         Catch ex As Exception

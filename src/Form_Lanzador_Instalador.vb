@@ -101,13 +101,13 @@ Public Class Form_Lanzador_Instalador
     ''' only on Yes.
     ''' </summary>
     Private Sub botSAL_Click(sender As Object, e As EventArgs) Handles botSAL.Click
-        If MsgBox(V_MensajeSalir, MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.Critical, V_MensajeSalirTitulo) = MsgBoxResult.Yes Then
+        If MsgBox(V_MensajeSalir, MsgBoxStyle.Question + MsgBoxStyle.YesNo, V_MensajeSalirTitulo) = MsgBoxResult.Yes Then
             Me.Close()
         End If
     End Sub
     ''' <summary>
     ''' The background work raises this event off the UI thread. With Iniciar True, Total becomes
-    ''' the bar's maximum. Otherwise Total is an absolute position. For example, if Value is 30 and
+    ''' the bar's maximum, or 0 when the size is unknown (-1). Otherwise Total is an absolute position. For example, if Value is 30 and
     ''' Total is 45, the bar is incremented by 15.
     ''' </summary>
     Private Sub prgEstado(Iniciar As Boolean, Total As Integer)
@@ -118,7 +118,7 @@ Public Class Form_Lanzador_Instalador
             Me.Invoke(d, New Object() {Iniciar, Total})
         Else
             If Iniciar = True Then
-                prgEST.Maximum = Total
+                prgEST.Maximum = Math.Max(Total, 0)
                 prgEST.Value = 0
             Else
                 prgEST.Increment(Total - prgEST.Value)

@@ -27,7 +27,7 @@ Public Class InstalacionTests
 
                 Assert.True(vLanzamiento.Fin(30))
                 Assert.Equal(0, vLanzamiento.CodigoSalida)
-                Assert.Equal("/instance=1" & vbLf & "/vIS_360=1 MYPRODUCTNAME=""FACTUSOL 360"" INSTALLDIR=""C:\Software WELTEVAN\FactuSOL" & vbLf, vLanzamiento.Salida)
+                Assert.Equal("/instance=1" & vbLf & "/vIS_360=1 MYPRODUCTNAME=""FACTUSOL 360"" INSTALLDIR=""C:\Software WELTEVAN\FactuSOL""" & vbLf, vLanzamiento.Salida)
             End Sub)
     End Sub
 
@@ -40,7 +40,7 @@ Public Class InstalacionTests
                 Assert.True(vLanzamiento.Fin(60))
                 Assert.Equal(0, vLanzamiento.CodigoSalida)
                 Assert.Equal("/instance=default" & vbLf, vLanzamiento.Salida)
-                Assert.Equal("GET /2021/Instalaciones/NOMINASOL.exe 200 OK" & vbLf, vLanzamiento.Peticiones())
+                Assert.Equal("GET https://downloads.example/2021/Instalaciones/NOMINASOL.exe 200 OK" & vbLf, vLanzamiento.Peticiones())
                 Assert.Equal(File.ReadAllBytes(Path.Combine(vLanzamiento.Carpeta, "servidor", "NOMINASOL.exe")), File.ReadAllBytes(Path.Combine(vLanzamiento.Casa, "Downloads", "NOMINASOL.exe")))
             End Sub)
     End Sub
@@ -53,7 +53,7 @@ Public Class InstalacionTests
 
                 ' The message box has the main window's title and a single OK button.
                 Assert.True(vLanzamiento.EsperarVentana("OK"))
-                Assert.Equal("GET /2021/Instalaciones/GESTORSOL.exe 404 Not Found" & vbLf, vLanzamiento.Peticiones())
+                Assert.Equal("GET https://downloads.example/2021/Instalaciones/GESTORSOL.exe 404 Not Found" & vbLf, vLanzamiento.Peticiones())
                 Assert.True(vLanzamiento.Teclear("Return", "OK"))
                 Assert.True(vLanzamiento.Fin(30))
                 Assert.Equal(0, vLanzamiento.CodigoSalida)
@@ -73,7 +73,7 @@ Public Class InstalacionTests
 
                 Assert.True(vLanzamiento.Fin(60))
                 Assert.Equal("/instance=default" & vbLf, vLanzamiento.Salida)
-                Assert.Equal("GET /2021/Instalaciones/CONTASOL.exe 200 OK" & vbLf, vLanzamiento.Peticiones())
+                Assert.Equal("GET https://downloads.example/2021/Instalaciones/CONTASOL.exe 200 OK" & vbLf, vLanzamiento.Peticiones())
                 Assert.True(File.Exists(Path.Combine(vLanzamiento.Casa, "CONTASOL.exe")))
             End Sub, ConDescargas:=False)
     End Sub

@@ -89,8 +89,14 @@ Public NotInheritable Class Lanzamiento
         vLibre.Start()
         Dim vPuerto As String = CType(vLibre.LocalEndpoint, IPEndPoint).Port.ToString()
         vLibre.Stop()
-        vServidor = fnc_Arrancar("mono", Nothing, Path.Combine(fnc_Binarios("stubs/ServidorDescargas"), "ServidorDescargas.exe"), vFicheros, vPuerto)
+        Dim vCertificado As String = Path.Combine(Carpeta, "downloads.example.crt")
+        vServidor = fnc_Arrancar("mono", Nothing, Path.Combine(fnc_Binarios("stubs/ServidorDescargas"), "ServidorDescargas.exe"), vFicheros, vPuerto, vCertificado)
         vServidor.StandardOutput.ReadLine()
+        ' The launcher trusts the server's certificate from Mono's user store under its HOME.
+        Using vCertSync As Process = fnc_Arrancar("cert-sync", Nothing, "--user", vCertificado)
+            vCertSync.StandardOutput.ReadToEnd()
+            vCertSync.WaitForExit()
+        End Using
         Return "http://127.0.0.1:" & vPuerto
     End Function
 
@@ -201,6 +207,7 @@ Public NotInheritable Class Lanzamiento
             vInicio.ArgumentList.Add(vArgumento)
         Next
         vInicio.Environment("HOME") = Casa
+        vInicio.Environment.Remove("XDG_CONFIG_HOME")
         vInicio.Environment("MONO_IOMAP") = "all"
         vInicio.Environment.Remove("http_proxy")
         If Proxy IsNot Nothing Then vInicio.Environment("http_proxy") = Proxy
