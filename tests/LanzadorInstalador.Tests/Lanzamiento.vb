@@ -93,10 +93,7 @@ Public NotInheritable Class Lanzamiento
         vServidor = fnc_Arrancar("mono", Nothing, Path.Combine(fnc_Binarios("stubs/ServidorDescargas"), "ServidorDescargas.exe"), vFicheros, vPuerto, vCertificado)
         vServidor.StandardOutput.ReadLine()
         ' The launcher trusts the server's certificate from Mono's user store under its HOME.
-        Using vCertSync As Process = fnc_Arrancar("cert-sync", Nothing, "--user", vCertificado)
-            vCertSync.StandardOutput.ReadToEnd()
-            vCertSync.WaitForExit()
-        End Using
+        fnc_Ejecutar("cert-sync", "--user", vCertificado)
         Return "http://127.0.0.1:" & vPuerto
     End Function
 
@@ -193,9 +190,14 @@ Public NotInheritable Class Lanzamiento
     End Function
 
     Private Function fnc_Xdotool(ParamArray Argumentos As String()) As String
-        Using vXdotool As Process = fnc_Arrancar("xdotool", Nothing, Argumentos)
-            Dim vTexto As String = vXdotool.StandardOutput.ReadToEnd()
-            vXdotool.WaitForExit()
+        Return fnc_Ejecutar("xdotool", Argumentos)
+    End Function
+
+    ''' <summary>Runs Programa as fnc_Arrancar does, waits for its end and returns its standard output.</summary>
+    Private Function fnc_Ejecutar(Programa As String, ParamArray Argumentos As String()) As String
+        Using vProceso As Process = fnc_Arrancar(Programa, Nothing, Argumentos)
+            Dim vTexto As String = vProceso.StandardOutput.ReadToEnd()
+            vProceso.WaitForExit()
             Return vTexto
         End Using
     End Function
