@@ -68,7 +68,7 @@ Public Class Clase_Lanzador_Instalador
     '**********************************************************************************************************************************
     Private Sub prc_LanzarProceso(sender As Object, Datos As DoWorkEventArgs)
 
-        Dim Ruta As String = System.Windows.Forms.Application.ExecutablePath.ToString
+        Dim Ruta As String = System.Windows.Forms.Application.ExecutablePath
         Dim Partes As String() = Ruta.Split("\")
         Dim Aplicacion As String = Partes(Partes.Count - 1)
         Dim RutaEjecucion As String = ""

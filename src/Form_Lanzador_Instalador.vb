@@ -131,7 +131,7 @@ Public Class Form_Lanzador_Instalador
     ''' case.
     ''' </summary>
     Private Sub prc_IdentificarInstalador()
-        Dim vInstalador As String = System.Windows.Forms.Application.ExecutablePath.ToString
+        Dim vInstalador As String = System.Windows.Forms.Application.ExecutablePath
         Dim vSeparadores() As String = vInstalador.Split("\"c)
         ' The last path segment is the file name.
         Dim vNombreAplicacion As String = vSeparadores(vSeparadores.Count - 1)
