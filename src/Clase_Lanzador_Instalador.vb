@@ -70,7 +70,6 @@ Public Class Clase_Lanzador_Instalador
 
         Dim Ruta As String = System.Windows.Forms.Application.ExecutablePath
         Dim Partes As String() = Ruta.Split("\")
-        Dim Aplicacion As String = Partes(Partes.Count - 1)
         Dim RutaEjecucion As String = ""
         Dim RutaDescargas As String
         For i As Integer = 0 To Partes.Count - 2

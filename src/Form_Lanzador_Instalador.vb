@@ -53,8 +53,6 @@ Public Class Form_Lanzador_Instalador
 
     Private Sub prc_ConfigurarControles()
         Dim vIcono As Drawing.Icon = Nothing
-        Dim vImagenIcono As Drawing.Image = Nothing
-        Dim vImagenPrincipal As Drawing.Image = Nothing
 
         Select Case V_Aplicacion
             Case "CONTASOL"
